@@ -221,6 +221,10 @@ SaveValue_Err:
         End Get
     End Property
 
+    Public Function [Get](ByVal GroupAndName As String) As String
+        Return Item(GroupAndName)
+    End Function
+
     ''' <summary>
     ''' Number uses Val, so "12abc" gives "12". Boolean is True only for "1". The yes/no types test
     ''' the first letter and raise an error on an empty string.
@@ -254,7 +258,7 @@ SaveValue_Err:
         End Select
     End Function
 
-    Public Sub Add(ByVal Group As String, ByVal ParamName As String, ByVal PType As ParamType, ByVal ParamDesc As String, ByVal Amendable As ParamAmendable, ByVal ParamWarning As String, ByVal ParamAllowable As String, ByVal ParamDefault As String)
+    Public Sub Add(ByVal Group As String, ByVal ParamName As String, ByVal PType As ParamType, ByVal ParamDesc As String, ByVal Amendable As ParamAmendable, Optional ByVal ParamWarning As String = "", Optional ByVal ParamAllowable As String = "", Optional ByVal ParamDefault As String = "")
         ' Add replaces the whole entry, including any loaded value, so Loaded is cleared to make
         ' the next Item reload stored values.
         mboolLoaded = False

@@ -327,7 +327,7 @@ exit_here:
                 ' follows its list position, so later entries keep their slots.
                 If init.Params.Exists(tgvParamGroups.Item(lngCount)) Then
                     tgvParamString.Separator = init.Params.mstrSepChar
-                    tgvParamString.Text = init.Params.Item(tgvParamGroups.Item(lngCount))
+                    tgvParamString.Text = init.Params.ItemString(tgvParamGroups.Item(lngCount))
                     lblPageHeader.Text = PageHeaders(lngPageNo.ToString())
                     Me.Controls("lblParamName" & (lngCount - 1).ToString()).Text = tgvParamString.Item("ParamName") & ":"
                     'Get the actual type

@@ -11,9 +11,6 @@ Module init
     Sub Main()
         Debug.Print("---------------------------------------")
 
-        Dim tvCommand As New TaggedValues
-        tvCommand.Text = StripQuotes(Command)
-
         ' All configuration lives under the user's Documents folder, so it needs no write access
         ' to the program folder.
         strDefaultFilePath = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) &
@@ -38,12 +35,21 @@ Module init
             frmRegisterUser.ShowDialog()
         End If
 
+        OpenCommand(Command)
+
+        Application.Run(frmMenu)
+    End Sub
+
+    Public Sub OpenCommand(ByVal pstrCommand As String)
+        Dim tvCommand As New TaggedValues
+        tvCommand.Text = StripQuotes(pstrCommand)
+
         ' A bare existing file path, quoted or not, is opened directly, so a database file can be
         ' started by double-click. Closing first drops any connection and parameters that are
         ' already held.
-        If MyFileExists(StripQuotes(Command)) Then
+        If MyFileExists(StripQuotes(pstrCommand)) Then
             AppClose()
-            AppOpen(StripQuotes(Command))
+            AppOpen(StripQuotes(pstrCommand))
         Else
             ' Otherwise only the tagged value Open names the database. Without it no database is
             ' opened and AppOpened stays False.
@@ -63,8 +69,6 @@ Module init
 
 
         tvCommand = Nothing
-
-        frmMenu.Show()
     End Sub
 
     ''' <summary>
