@@ -15,7 +15,7 @@ Public Class frmRegisterUser
     Public ExpireMonth As Long
     Public ExpireYear As Long
     Public ShowRegForm As Boolean
-    Public h2alic As h2a.RenvaBexV2                       ' here we instanciate the h2aLic object that handles the h2a license checking
+    Public h2alic As renvaBex.ProductLicense                      ' here we instanciate the h2aLic object that handles the h2a license checking
     Private FormLoaded As Boolean = False
 
     ''' <summary>
@@ -60,7 +60,7 @@ Public Class frmRegisterUser
             LicenceNo = getLicenceNo()
             ' h2alic exists only after this line, so CallHome and getLicence must not run before
             ' FormLoad.
-            h2alic = New h2a.RenvaBexV2(LicenceNo, AppName)
+            h2alic = New renvaBex.ProductLicense(LicenceNo, AppName)
             getLicence()
         Catch ex As Exception
             MsgBox(ex.Message)

@@ -138,6 +138,35 @@ namespace renvaBex
         {
             get { return allowed; }
         }
+        /// <summary>
+        /// The name the licence is registered to: this machine's user name, which the user quotes
+        /// when asking for a licence.
+        /// </summary>
+        public string RegisteredUser
+        {
+            get { return Environment.UserName; }
+        }
+        /// <summary>
+        /// The licence's state in words, for the top of the registration window.
+        /// </summary>
+        public string LicenceInfoText
+        {
+            get { return String.Format("Licence status: {0} (source: {1}), expires: {2}", status, source, Expires); }
+        }
+        /// <summary>
+        /// A licence is held that Uninstall can give back.
+        /// </summary>
+        public bool UninstallAvailable
+        {
+            get { return allowed && _licenceKey != String.Empty; }
+        }
+        /// <summary>
+        /// The registration window is needed while the licence does not allow use.
+        /// </summary>
+        public bool ShowRegForm
+        {
+            get { return !allowed; }
+        }
 
         #endregion
 
@@ -566,8 +595,9 @@ namespace renvaBex
             // Replace the beginning of the path with the \\user\\appdata folder
             currentDirectory = currentDirectory.Replace(programFiles + " (x86)", System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData));
             // Paths under Program Files move to ApplicationData. Any other working directory is
-            // used as it is.
-            currentDirectory = currentDirectory.Replace(programFiles, System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData));
+            // used as it is, as it is where there is no Program Files folder (Mono gives "").
+            if (programFiles != String.Empty)
+                currentDirectory = currentDirectory.Replace(programFiles, System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData));
 
             // Create the folder if it does not exist
             try { Directory.CreateDirectory(currentDirectory); }
