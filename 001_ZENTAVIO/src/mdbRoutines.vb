@@ -317,6 +317,12 @@ ErrorHandler:
         glrSplitPath(gstrMDBPath, strFolder, strName, strDrive, strExt)
         strTemp = strFolder & strName & strTemp
 
+        ' Compact into the temporary copy, then put the copy in the database's place
+        CreateObject("JRO.JetEngine").CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & gstrMDBPath, _
+            "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strTemp)
+        Kill(gstrMDBPath)
+        Rename(strTemp, gstrMDBPath)
+
         ' Open the connection
         OpenMDB()
 
