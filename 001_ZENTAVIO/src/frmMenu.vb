@@ -127,6 +127,9 @@ Public Class frmMenu
     End Sub
 
     Private Sub mnuSettingsLookup_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuSettingsLookup.Click
+        ' The window is an MDI child from the start, as its Load makes it (Mono reloads a window
+        ' whose MDI parent changes while it loads).
+        frmLookup.MdiParent = Me
         frmLookup.Show()
     End Sub
 

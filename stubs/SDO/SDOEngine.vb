@@ -212,7 +212,7 @@ Public Class TransactionPost
                 If astrInvoice Is Nothing Then Return mEngine.LastError.Fail("No transaction " & strAllocate & " on account " & strAccount & " to allocate to")
                 tfAllocations.Rows.Add({CStr(lngNumber), tfTrans.Value(astrInvoice, "TRAN_NUMBER"), (Val(fldItem.Text("NET_AMOUNT")) + Val(fldItem.Text("TAX_AMOUNT"))).ToString(Globalization.CultureInfo.InvariantCulture)})
             End If
-            tfTrans.Rows.Add(tfTrans.Names.Select(Function(strName) If(strName = "TRAN_NUMBER", CStr(lngNumber), If(fldItem.Values.ContainsKey(strName), fldItem.Text(strName), Header.Fields.Text(strName)))).ToArray())
+            tfTrans.Rows.Add(tfTrans.Names.Select(Function(strName) If(strName = "TRAN_NUMBER", CStr(lngNumber), If(Header.Fields.Values.ContainsKey(strName), Header.Fields.Text(strName), fldItem.Text(strName)))).ToArray())
         Next
         tfTrans.Save()
         tfAllocations.Save()
