@@ -27,6 +27,10 @@ Module Child
             Else
                 licence.Hide()
             End If
+        ElseIf Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Modal AndAlso f.Visible) Then
+            Dim dialog As Form = Application.OpenForms.Cast(Of Form)().Last(Function(f) f.Modal AndAlso f.Visible)
+            Console.WriteLine("Unexpected dialog: " & dialog.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(dialog))
+            dialog.DialogResult = DialogResult.Cancel
         ElseIf menu IsNot Nothing AndAlso menu.Visible Then
             Console.WriteLine("Main window: " & menu.Text & " | database open: " & AppOpened)
             menu.Close()
@@ -40,9 +44,11 @@ Module Child
         Dim info As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ZENTAVIO.Tests.exe") & """ " & commandLine) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         info.EnvironmentVariables("ZENTAVIO_SCENARIO") = scenario
         Using child As Process = Process.Start(info)
-            Dim output As String = child.StandardOutput.ReadToEnd() & child.StandardError.ReadToEnd()
+            Dim output As Threading.Tasks.Task(Of String) = child.StandardOutput.ReadToEndAsync()
+            Dim errors As Threading.Tasks.Task(Of String) = child.StandardError.ReadToEndAsync()
             If Not child.WaitForExit(60000) Then child.Kill()
-            Return Tuple.Create(child.ExitCode, output)
+            child.WaitForExit()
+            Return Tuple.Create(child.ExitCode, output.Result & errors.Result)
         End Using
     End Function
 
