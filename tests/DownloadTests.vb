@@ -1,7 +1,7 @@
 Public Class DownloadTests
 
     Public Const Invoice As String = "1234567,5012345678900,Bookshop Ltd,7654321,9780001112223,Penguin Books,1234567,5012345678900,05-Nov-2026,INV1001,INV,05-Dec-2026,GBP,120.00,20.00,120.00,20.00,A,A,INV1001"
-    Public Const Credit As String = "1234567,5012345678900,Bookshop Ltd,7650000,9780009998887,Harper Books,7777777,5012345678901,06-Nov-2026,CRN2002,CRN,06-Dec-2026,GBP,-24.00,-4.00,-24.00,-4.00,A,A,CRN2002"
+    Public Const Credit As String = "1234567,5012345678900,Bookshop Ltd,7650000,9780009998887,""Harper Books, UK"",7777777,5012345678901,06-Nov-2026,CRN2002,CRN,06-Dec-2026,GBP,-24.00,-4.00,-24.00,-4.00,A,A,CRN2002"
     Public Const InvoicePaid As String = "7654321,9780001112223,Penguin Books,05-Nov-2026,INV1001,GBP,INV,30-Nov-2026,120.00,20.00,0.00,0.00,120.00"
     Public Const CreditPaid As String = "7650000,9780009998887,Harper Books,06-Nov-2026,CRN2002,GBP,CRN,15-Dec-2026,-24.00,-4.00,0.00,0.00,-24.00"
 
@@ -34,7 +34,7 @@ Public Class DownloadTests
                    MatchedAccount()
                    Execute("delete from tblAccLookup where PubEan = '9780009998887'")
                    Assert.Equal(1, DownloadAndValidateStatements("zttblStatementTrans", True))
-                   Assert.Equal("Harper Books", LookupPubEan("9780009998887"))
+                   Assert.Equal("Harper Books, UK", LookupPubEan("9780009998887"))
                End Sub)
     End Sub
 

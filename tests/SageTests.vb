@@ -122,4 +122,51 @@ Public Class SageTests
                End Sub)
     End Sub
 
+    <Fact>
+    Sub TheImportTakesTheRowsAndReferencesTheSettingsName()
+        UI.Run(Sub()
+                   Dim row As Func(Of String, String, String, String) = Function(reference, status, day) DownloadTests.Invoice.Replace("05-Nov-2026,INV1001", day & "," & reference).Replace(",A,A,", "," & status & "," & status & ",")
+                   Downloaded({row("INV1001", "A", "05-Nov-2026"), row("ABCDEFGHIJ12", "V", "06-Nov-2026"), row("INV1003", "X", "07-Nov-2026"), row("INV1004", "A", "31-Oct-2026")})
+                   Params.SaveValue("Accounts", "ImportStatusType", "V")
+                   Params.SaveValue("Accounts", "IgnoreRecordsBeforeDate", "01-Nov-2026")
+                   Params.SaveValue("SageAccounts", "LongInvRef", "Left")
+                   Using dialogs As New Dialogs(SageWarning)
+                       Assert.Equal(2, AccountsImportStatements("zttblStatementTrans"))
+                   End Using
+                   AccountsCloseLink()
+                   Assert.Equal({"INV1001", "ABCDEFGH"}, Sage("transactions.txt").Select(Function(t) t("INV_REF")))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Sub CashAccountingPaymentsCarryTheVatAndStayUnallocatedWhenAsked()
+        UI.Run(Sub()
+                   Downloaded()
+                   ClearMDBTable("zttblStatementTrans")
+                   Params.SaveValue("SageAccounts", "VatCashAccounting", "Yes")
+                   Params.SaveValue("Accounts", "AllocatePayments", "No")
+                   DownloadAndValidatePayments("zttblPaymentTrans", True, "31-Dec-2026")
+                   Using dialogs As New Dialogs(SageWarning)
+                       Assert.Equal(2, AccountsImportPayments("zttblPaymentTrans"))
+                   End Using
+                   AccountsCloseLink()
+                   Assert.Equal({"8 PEN001 2026-12-31 BatchPay 1200  100 20 1", "8 HAR001 2026-12-31 BatchPay 1200  -20 -4 2"}, Sage("transactions.txt").Skip(2).Select(AddressOf Posted))
+                   Assert.Empty(Sage("allocations.txt"))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Sub AWrongSagePasswordFailsTheImportAndKeepsTheRows()
+        UI.Run(Sub()
+                   Downloaded()
+                   Params.SaveValue("SageAccounts", "Password", "wrong")
+                   Using dialogs As New Dialogs(Dialogs.Press("OK"))
+                       Assert.Equal(-1, AccountsImportStatements("zttblStatementTrans"))
+                       Assert.StartsWith("Failed to logon to accounts package", Assert.Single(dialogs.Texts))
+                   End Using
+                   AccountsCloseLink()
+                   Assert.Equal(2, Query("select * from zttblStatementTrans").Length)
+               End Sub)
+    End Sub
+
 End Class
