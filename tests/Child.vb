@@ -1,9 +1,8 @@
-Imports System.Diagnostics
-
 ''' <summary>
 ''' The program's own start in a child process, whose command line is the program's: runs init.Main
 ''' and prints what its windows show. ZENTAVIO_SCENARIO "exit" clicks Exit on the licence window;
-''' "main" goes behind it and closes the main window once it shows.
+''' "main" goes behind it and closes the main window once it shows. A dialog it does not expect is
+''' printed and cancelled.
 ''' </summary>
 Module Child
 

@@ -1,5 +1,4 @@
 Imports System.Collections.Concurrent
-Imports System.Diagnostics
 Imports System.Threading
 Imports Mono.Data.Sqlite
 

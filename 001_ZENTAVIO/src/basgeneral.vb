@@ -627,7 +627,7 @@ ExitPoint:
         objFile.OpenFile()
 
         ' Three reads stop on the HEADER line, the same line CheckDownloadFile tested. The pay
-        ' date is its sixth field.
+        ' date is its fifth field.
         Dim i As Integer = 3
         While i > 0
             objFile.ReadNext()
@@ -637,7 +637,7 @@ ExitPoint:
         objList.Text = objFile.Text
         objFile.CloseFile()
 
-        'Return the value, index from 0 here
+        'Return the value, CommaList counts from 1
         GetPayDate = objList.Item(5)
 
         objList = Nothing
