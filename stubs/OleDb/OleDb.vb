@@ -113,7 +113,7 @@ Namespace Global.System.Data.OleDb
         Private Function FillFromText(ByVal dataSet As DataSet) As Integer
             Dim strFile As String = Regex.Match(SelectCommand.CommandText, "^\s*select\s+\*\s+from\s+(.+?)\s*$", RegexOptions.IgnoreCase).Groups(1).Value
             Dim astrLines() As String = File.ReadAllLines(Path.Combine(SelectCommand.Connection.TextFolder, OleDbConnection.LocalPath(strFile)))
-            Dim dtTable As DataTable = dataSet.Tables.Add(If(TableMappings.Contains("Table"), TableMappings("Table").DataSetTable, "Table"))
+            Dim dtTable As DataTable = dataSet.Tables.Add("Table")
             For Each strName As String In SplitCsv(astrLines(0))
                 dtTable.Columns.Add(strName, GetType(String))
             Next
