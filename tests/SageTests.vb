@@ -52,8 +52,12 @@ Public Class SageTests
                        Dim suppliers As DataTable = CType(lookup.DataGridView1.Columns("Sage Supplier"), DataGridViewComboBoxColumn).DataSource
                        Assert.Equal({"PEN001 - Penguin Books", "HAR001 - Harper Books"}, suppliers.Rows.Cast(Of DataRow).Select(Function(r) r("DisplayName").ToString()))
                        Dim row As DataGridViewRow = lookup.DataGridView1.Rows.Cast(Of DataGridViewRow).First(Function(r) r.Cells("PubEan").Value = "9780009998887")
-                       row.Cells("Sage Supplier").Value = "PEN001"
-                       lookup.BindingContext(lookup.DataGridView1.DataSource, "lookup").EndCurrentEdit()
+                       ' As a user picks it: the drop-down's entry, then another row.
+                       lookup.DataGridView1.CurrentCell = row.Cells("Sage Supplier")
+                       lookup.DataGridView1.BeginEdit(True)
+                       CType(lookup.DataGridView1.EditingControl, ComboBox).SelectedIndex = 0
+                       lookup.DataGridView1.CurrentCell = lookup.DataGridView1.Rows(If(row.Index = 0, 1, 0)).Cells("Sage Supplier")
+                       Assert.Equal("PEN001", row.Cells("Sage Account").Value)
                        lookup.Close()
                        Forms.frmMenu.Close()
                        Assert.Equal({"Registration Failed"}, dialogs.Texts.Select(Function(t) If(t.StartsWith("3rd Party"), "Registration Failed", t)))

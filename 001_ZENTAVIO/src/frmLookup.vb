@@ -80,6 +80,18 @@ Public Class frmLookup
 
     End Sub
 
+    ''' <summary>
+    ''' Mono's combo box cell stores the picked supplier's display text in AccountRef; this puts
+    ''' that supplier's account code in its place.
+    ''' </summary>
+    Private Sub DataGridView1_CellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles DataGridView1.CellValueChanged
+        If e.RowIndex < 0 OrElse DataGridView1.Columns(e.ColumnIndex).Name <> "Sage Supplier" Then Exit Sub
+        Dim cell As DataGridViewCell = DataGridView1.Rows(e.RowIndex).Cells(e.ColumnIndex)
+        For Each supplier As DataRow In CType(DataGridView1.Columns(e.ColumnIndex), DataGridViewComboBoxColumn).DataSource.Rows
+            If supplier("DisplayName").ToString() = Convert.ToString(cell.Value) Then cell.Value = supplier("AccountCode")
+        Next
+    End Sub
+
     Private Sub UpdateDB()
         Dim cmd As OleDbCommand = New OleDbCommand()
         Dim dr As DataRow
