@@ -41,6 +41,31 @@ Public Class ParameterTests
     End Sub
 
     <Fact>
+    Sub SavingAValueKeepsTheOtherStoredValuesAndNoConnectionOpen()
+        UI.Run(Sub()
+                   OpenNewDatabase()
+                   Params.SaveValue("BatchDetails", "TimeoutConnect", "90000")
+                   Dim store As New AppParamsMDB With {.DBPath = gstrMDBPath}
+                   store.Add("BatchDetails", "TimeoutConnect", AppParamsMDB.ParamType.ParamNumber, "", AppParamsMDB.ParamAmendable.AmendOK, "", "", "150000")
+                   store.Add("BatchDetails", "User", AppParamsMDB.ParamType.ParamText, "", AppParamsMDB.ParamAmendable.AmendOK)
+                   Dim openFiles As Integer = HandlesOn(Database)
+                   store.SaveValue("BatchDetails", "User", "U2")
+                   Assert.Equal("90000", store.Item("BatchDetails/TimeoutConnect"))
+                   Params.Load()
+                   Assert.Equal(openFiles, HandlesOn(Database))
+               End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' How many of this process's open files are the given file.
+    ''' </summary>
+    Private Function HandlesOn(ByVal path As String) As Integer
+        Using find As Process = Process.Start(New ProcessStartInfo("find", "/proc/" & Process.GetCurrentProcess().Id & "/fd -lname " & path) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Return find.StandardOutput.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Length
+        End Using
+    End Function
+
+    <Fact>
     Sub GroupsAndItemsInGroupListEveryParameter()
         UI.Run(Sub()
                    OpenNewDatabase()

@@ -114,6 +114,7 @@ Load_CleanUp:
         ' Loaded is set even when loading fails, so Item does not retry the load.
         mboolLoaded = True
         tvParam = Nothing
+        cn.Close()
         cn = Nothing
         Exit Function
 
@@ -142,6 +143,8 @@ Load_Err:
 
         On Error GoTo SaveValue_Err
 
+        ' Stored values are loaded first, so that marking the store loaded below holds true.
+        If Not mboolLoaded Then Load()
         cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & mstrDBPath & ";"
         cn.Open()
         cmd.Connection = cn
@@ -181,6 +184,7 @@ SaveValue_CleanUp:
         mboolLoaded = True
         cmd = Nothing
         tvParam = Nothing
+        cn.Close()
         cn = Nothing
         Exit Sub
 
@@ -227,7 +231,7 @@ SaveValue_Err:
 
     ''' <summary>
     ''' Number uses Val, so "12abc" gives "12". Boolean is True only for "1". The yes/no types test
-    ''' the first letter and raise an error on an empty string.
+    ''' the first letter, so an empty string gives "False".
     ''' </summary>
     Private Function FormatedValue(ByVal strT As String, ByVal PType As ParamType) As String
         Select Case PType
@@ -238,9 +242,9 @@ SaveValue_Err:
             Case ParamType.ParamBoolean
                 Return IIf(strT = "1", "True", "False").ToString
             Case ParamType.ParamYesNo
-                Return IIf(strT.Substring(0, 1).ToUpper = "Y", "True", "False").ToString
+                Return IIf(Left(strT, 1).ToUpper = "Y", "True", "False").ToString
             Case ParamType.ParamYesNoBoolean
-                Return IIf(strT.Substring(0, 1).ToUpper = "Y" Or strT = "1", "True", "False").ToString
+                Return IIf(Left(strT, 1).ToUpper = "Y" Or strT = "1", "True", "False").ToString
             Case ParamType.ParamFilePath
                 Return strT
             Case ParamType.ParamFolderPath

@@ -34,6 +34,10 @@ Namespace Global.System.Data.OleDb
             End If
         End Sub
 
+        Public Sub Close()
+            If Database IsNot Nothing Then Database.Close()
+        End Sub
+
         ''' <summary>
         ''' SQLite is native code and knows nothing of MONO_IOMAP, so backslashes become slashes.
         ''' </summary>
