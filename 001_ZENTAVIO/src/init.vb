@@ -519,6 +519,7 @@ ErrorHandler:
                 strText = Left(strText, Len(strText) - 1)
             End If
             FindSageDataPath = strText & "\accdata\"
+            f.CloseFile()
             f = Nothing
 
         Else

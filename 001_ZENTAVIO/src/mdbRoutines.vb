@@ -4,7 +4,7 @@ Module mdbroutines
     '   product and they should be the ONLY ones ALTERED 
     '   If you use other VERY similar modules - just copy these in
     Public gstrMDBPath As String
-    Public cnnMDB As New OleDb.OleDbConnection
+    Public cnnMDB As OleDb.OleDbConnection
 
     Public Sub UpgradeDB()
         ' This should be executed every time you add / chnage any data 
@@ -86,6 +86,7 @@ Module mdbroutines
 
     Public Sub CloseMDB()
 
+        If Not cnnMDB Is Nothing Then cnnMDB.Close()
         cnnMDB = Nothing
 
     End Sub
