@@ -73,6 +73,29 @@ Public Class DownloadTests
     End Sub
 
     <Fact>
+    Sub ARowWithABlankAmountFailsTheDownload()
+        UI.Run(Sub()
+                   MatchedAccount({Invoice.Replace("120.00,20.00,A", "120.00,,A")})
+                   Assert.Equal(-1, DownloadAndValidateStatements("zttblStatementTrans", True))
+                   PortalAccount("1234567", "pw", {}, {InvoicePaid.Replace("20.00,0.00", ",0.00")})
+                   Assert.Equal(-1, DownloadAndValidatePayments("zttblPaymentTrans", True))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Sub ASilentRunShowsNoDialogWhenThePortalCannotBeReached()
+        UI.Run(Sub()
+                   MatchedAccount()
+                   Params.SaveValue("BatchDetails", "BaseUrl", "http://127.0.0.1:1/portal?")
+                   Using dialogs As New Dialogs()
+                       Assert.Equal(-1, DownloadAndValidateStatements("zttblStatementTrans", True))
+                       Assert.Equal(-1, DownloadAndValidatePayments("zttblPaymentTrans", True))
+                       Assert.Empty(dialogs.Texts)
+                   End Using
+               End Sub)
+    End Sub
+
+    <Fact>
     Sub PaymentsDownloadTakesThePayDateFromTheFile()
         UI.Run(Sub()
                    MatchedAccount()

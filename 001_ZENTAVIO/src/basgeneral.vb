@@ -461,16 +461,22 @@ ExitPoint:
                     mdbroutines.OutputToLog("Statement download failed from URL: " & strLogUrl, 1)
                     mdbroutines.OutputToLog("Statement download return status: " & objHTTP.StatusText, 1)
 
-                    MsgBox("Statement download failed with status=" & objHTTP.StatusText, MsgBoxStyle.Critical, "Download failed")
+                    If Not pintSilent Then
+                        MsgBox("Statement download failed with status=" & objHTTP.StatusText, MsgBoxStyle.Critical, "Download failed")
+                    End If
                 End If
 
             Catch ex As Exception
                 mdbroutines.OutputToLog("Statement download exception from URL: " & strLogUrl, 1)
                 mdbroutines.OutputToLog("Statement download exception msg: " & ex.Message, 1)
-                MsgBox(ex.Message)
+                If Not pintSilent Then
+                    MsgBox(ex.Message)
+                End If
             End Try
         Else
-            MsgBox("Connection validation error, Contact system support", MsgBoxStyle.Critical, "Connection Error")
+            If Not pintSilent Then
+                MsgBox("Connection validation error, Contact system support", MsgBoxStyle.Critical, "Connection Error")
+            End If
         End If
 
 
@@ -569,16 +575,22 @@ ExitPoint:
                     mdbroutines.OutputToLog("Payment download failed from URL: " & strLogUrl, 1)
                     mdbroutines.OutputToLog("Payment download return status: " & objHTTP.StatusText, 1)
 
-                    MsgBox("Payment download failed with status=" & objHTTP.StatusText, MsgBoxStyle.Critical, "Download failed")
+                    If Not pintSilent Then
+                        MsgBox("Payment download failed with status=" & objHTTP.StatusText, MsgBoxStyle.Critical, "Download failed")
+                    End If
                 End If
             Catch ex As Exception
                 mdbroutines.OutputToLog("Payment download exception from URL: " & strLogUrl, 1)
                 mdbroutines.OutputToLog("Payment download exzception message: " & ex.Message, 1)
-                MsgBox(ex.Message)
+                If Not pintSilent Then
+                    MsgBox(ex.Message)
+                End If
             End Try
 
         Else
-            MsgBox("Connection validation error, Contact system support", MsgBoxStyle.Critical, "Connection Error")
+            If Not pintSilent Then
+                MsgBox("Connection validation error, Contact system support", MsgBoxStyle.Critical, "Connection Error")
+            End If
 
         End If
 
@@ -605,7 +617,7 @@ ExitPoint:
 
         ' The compare ignores case and includes the comma, so the first field must be exactly
         ' HEADER.
-        If objFile.Text.Substring(0, 7).ToUpper = "HEADER," Then
+        If Left(objFile.Text, 7).ToUpper = "HEADER," Then
             CheckDownloadFile = "OK"
         Else
             ' Any other first line, such as error text from the service, is returned and shown to
@@ -661,9 +673,9 @@ ExitPoint:
         Dim strFileDirectory As String
 
 
-        ' From here a failing statement is skipped and the next one runs. A row whose insert fails
-        ' has already been counted in lngRowCount, so the trailer check compares rows read, not
-        ' rows stored.
+        ' From here a failing statement is skipped and the next one runs. A row whose values or
+        ' insert fail sets lngTransLines to -1, so the run fails rather than counting a row that
+        ' was not stored as it was read.
         On Error Resume Next
 
         ' Open the connections to the download CSV file and the MS Access Payments Table
@@ -685,6 +697,7 @@ ExitPoint:
         Dim ds As New DataSet("downloadrows")
         Dim xx As String = ""
         adp.Fill(ds)
+        cnnCSV.Close()
 
         '        FOR EACH ROW OF DATA CREATE A NEW RECORD
         Dim oRow As DataRow
@@ -754,6 +767,7 @@ ExitPoint:
                     ' Level 4 logs only the SQL text with its placeholders, not the row values.
                     mdbroutines.OutputToLog("Insert Statement sql: " & strSQLIns & strSQLVals, 4)
                     cmdCSV.ExecuteNonQuery()
+                    If Err.Number <> 0 Then lngTransLines = -1
 
 
                 End If ' Past header lines
@@ -792,7 +806,8 @@ ExitRoutine:
         cmdCSV = Nothing
         cnnCSV = Nothing
 
-        ' A lngTransLines of 0 means the trailer matched, so the data row count is returned.
+        ' A lngTransLines of 0 means every row was stored and the trailer matched, so the data row
+        ' count is returned.
         ' Otherwise the negative code is returned, which callers treat as a failed download.
         ProcessStatementsStageOne = IIf(lngTransLines = 0, lngRowCount - STATHEADERS, lngTransLines)
         HourGlass(False)
@@ -835,6 +850,7 @@ ExitRoutine:
         Dim ds As New DataSet("downloadrows")
         Dim xx As String = ""
         adp.Fill(ds)
+        cnnCSV.Close()
 
         '        FOR EACH ROW OF DATA CREATE A NEW RECORD
         Dim oRow As DataRow
@@ -901,6 +917,7 @@ ExitRoutine:
                     cmdCSV.Parameters.AddWithValue("PayDate", strProcDate)
                     cmdCSV.Parameters.AddWithValue("CurrencyCode", ExtractField(oRow, PAYCurrency))
                     cmdCSV.ExecuteNonQuery()
+                    If Err.Number <> 0 Then lngTransLines = -1
                 End If ' Past header lines
             End If ' Is trailer line 
 
