@@ -179,8 +179,8 @@ Public Class frmWizard
                     End If
                 Case AppParamsMDB.ParamType.ParamYesNoBoolean
                     'Must be Yes, No, Y, N, 0 or 1
-                    If Me.Controls("ParamValue" & index.ToString).Text <> 0 And _
-                       Me.Controls("ParamValue" & index.ToString).Text <> 1 And _
+                    If Me.Controls("ParamValue" & index.ToString).Text <> "0" And _
+                       Me.Controls("ParamValue" & index.ToString).Text <> "1" And _
                        UCase(Me.Controls("ParamValue" & index.ToString).Text) <> "YES" And _
                        UCase(Me.Controls("ParamValue" & index.ToString).Text) <> "NO" And _
                        UCase(Me.Controls("ParamValue" & index.ToString).Text) <> "Y" And _
@@ -448,9 +448,9 @@ exit_here:
                 ' converted to Boolean here.
                 Return IIf(pstrActual = "1" Or pstrActual, "1", "0")
             Case AppParamsMDB.ParamType.ParamYesNo
-                Return IIf(pstrActual.Substring(0, 1).ToUpper = "Y" Or pstrActual, "Yes", "No")
+                Return IIf(pstrActual.Substring(0, 1).ToUpper = "Y" Or pstrActual = "True", "Yes", "No")
             Case AppParamsMDB.ParamType.ParamYesNoBoolean
-                Return IIf(pstrActual.Substring(0, 1).ToUpper = "Y" Or pstrActual = "1" Or pstrActual, "Yes", "No")
+                Return IIf(pstrActual.Substring(0, 1).ToUpper = "Y" Or pstrActual = "1" Or pstrActual = "True", "Yes", "No")
             Case Else
                 Return pstrActual
         End Select
