@@ -80,6 +80,7 @@ Next_Version:
         End If
 
 50:     mintConnected = True
+        lngVersion = 24 + I
 
 55:     I = -1
 
