@@ -524,8 +524,6 @@ ExitPoint:
                 System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
                 objHTTP.SetTimeouts(0, CInt(init.Params.get("BatchDetails/TimeoutConnect")), _
                     CInt(init.Params.get("BatchDetails/TimeoutSendReceive")), CInt(init.Params.get("BatchDetails/TimeoutSendReceive")))
-
-                objHTTP.SetTimeouts(0, 60000, 60000, 60000)
                 objHTTP.Open("GET", strMessage)
                 objHTTP.Send()
 
