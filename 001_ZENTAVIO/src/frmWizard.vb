@@ -109,9 +109,9 @@ Public Class frmWizard
 
                 'Colour Picker
                 vrtSelectedItem = New System.Windows.Forms.ColorDialog
-                vrtSelectedItem.Color = Me.Controls("ParamValue" & Index.ToString).Text
-                vrtSelectedItem.ShowColor()
-                Me.Controls("ParamValue" & Index.ToString).Text = vrtSelectedItem.Color
+                vrtSelectedItem.Color = ColorTranslator.FromOle(Val(Me.Controls("ParamValue" & Index.ToString).Text))
+                vrtSelectedItem.ShowDialog()
+                Me.Controls("ParamValue" & Index.ToString).Text = ColorTranslator.ToOle(vrtSelectedItem.Color)
                 vrtSelectedItem = Nothing
 
         End Select
