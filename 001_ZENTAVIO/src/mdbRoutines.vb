@@ -80,6 +80,8 @@ Module mdbroutines
 
         Catch ex As Exception
             MsgBox(ex.Message)
+            ' Dropped, so that the next OpenMDB tries again.
+            cnnMDB = Nothing
         End Try
 
     End Sub
@@ -222,14 +224,16 @@ ErrorHandler:
 
         strMsg = ""
 
-        da.Fill(ds)
+        Try
+            da.Fill(ds)
 
-        For Each dr In ds.Tables(0).Rows
-            tfFile.Text = dr!LogDateTime.ToString & ": " & dr!LogText.ToString
-            tfFile.OutputLine()
-        Next
-
-        tfFile.CloseFile()
+            For Each dr In ds.Tables(0).Rows
+                tfFile.Text = dr!LogDateTime.ToString & ": " & dr!LogText.ToString
+                tfFile.OutputLine()
+            Next
+        Finally
+            tfFile.CloseFile()
+        End Try
 
     End Sub
 
