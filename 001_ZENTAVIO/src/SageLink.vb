@@ -39,9 +39,9 @@ Public Class SageLink
 
     On Error GoTo Add_Error
 
-    OutputToLog("Attempting connections to " & 21 & " sage versions (from version " & 24 & ")", 3)
+    OutputToLog("Attempting connections to " & SAGEVERSIONS & " sage versions (from version " & SAGEVERSIONSTART & ")", 3)
 
-    Dim I As Integer = 21
+    Dim I As Integer = SAGEVERSIONS
 
 Next_Version:
     Do While I > 0
@@ -54,17 +54,17 @@ Next_Version:
 
 6:
 7:
-10:   OutputToLog("Attempt to link to sage version " & 24 + I & " (SDOEngine." & 24 + I & ")", 3)
+10:   OutputToLog("Attempt to link to sage version " & SAGEVERSIONSTART + I & " (SDOEngine." & SAGEVERSIONSTART + I & ")", 3)
 
-11:   oSDO = CreateObject("SDOEngine." & 24 + I)
+11:   oSDO = CreateObject("SDOEngine." & SAGEVERSIONSTART + I)
 
 30:   If Not oSDO.IsRegistered Then
 
 32:     If oSDO.Register("SAGESDO", "YOUR_SDO_KEY", "ExampleBatch", "Batch", 10) Then
-34:       OutputToLog("3rd Party Integration has been enabled for version " & 24 + I, 1)
+34:       OutputToLog("3rd Party Integration has been enabled for version " & SAGEVERSIONSTART + I, 1)
 
         Else
-36:       OutputToLog("3rd Party Integration has NOT been enabled for version " & 24 + I & ", Error=" & oSDO.LastError.Code, 1)
+36:       OutputToLog("3rd Party Integration has NOT been enabled for version " & SAGEVERSIONSTART + I & ", Error=" & oSDO.LastError.Code, 1)
 
         End If
 
@@ -80,7 +80,7 @@ Next_Version:
         End If
 
 50:     mintConnected = True
-        lngVersion = 24 + I
+        lngVersion = SAGEVERSIONSTART + I
 
 55:     I = -1
 
