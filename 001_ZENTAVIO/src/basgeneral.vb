@@ -415,7 +415,7 @@ ExitPoint:
 
                     Dim objTextFile As New TextFile
 
-                    '(1) create a text file 
+                    'create a text file 
                     objTextFile.OpenMode = TextFile.TextFileOpenMode.tfOpenTruncateWrite
                     objTextFile.Path = init.Params.get("Config/TempFolder") & pstrFileName
                     objTextFile.OpenFile()
@@ -532,7 +532,7 @@ ExitPoint:
 
                     Dim objTextFile As New TextFile
 
-                    '(1) create a text file 
+                    'create a text file 
                     objTextFile.OpenMode = TextFile.TextFileOpenMode.tfOpenTruncateWrite
                     objTextFile.Path = init.Params.get("Config/TempFolder") & pstrFileName
                     objTextFile.OpenFile()
@@ -638,7 +638,7 @@ ExitPoint:
 
         ' Three reads stop on the HEADER line, the same line CheckDownloadFile tested. The pay
         ' date is its fifth field.
-        Dim i As Integer = 3
+        Dim i As Integer = PAYHEADERS
         While i > 0
             objFile.ReadNext()
             i = i - 1
@@ -693,7 +693,6 @@ ExitPoint:
         ' Read the downloaded CSV File
         Dim adp As New OleDbDataAdapter("Select * from " & pstrFileName, cnnCSV)
         Dim ds As New DataSet("downloadrows")
-        Dim xx As String = ""
         adp.Fill(ds)
         cnnCSV.Close()
 
@@ -717,7 +716,7 @@ ExitPoint:
 
             ' Trailer rows are never counted as data. If there are several, the count from the
             ' last one is kept.
-            If ExtractField(oRow, STATBsSan) = STATTRAILERTEXT Then
+            If ExtractField(oRow, STATTRAILERTEXTFIELDNUMBER) = STATTRAILERTEXT Then
                 lngTrailerCount = ExtractField(oRow, STATTRAILERRECCOUNTFIELDNUMBER) ' Assign the value last encountered from file against the int variable
             Else
 
@@ -846,7 +845,6 @@ ExitRoutine:
         ' Read the downloaded CSV File
         Dim adp As New OleDbDataAdapter("Select * from " & pstrFileName, cnnCSV)
         Dim ds As New DataSet("downloadrows")
-        Dim xx As String = ""
         adp.Fill(ds)
         cnnCSV.Close()
 
@@ -866,7 +864,7 @@ ExitRoutine:
 
         For Each oRow In ds.Tables(0).Rows()
 
-            If ExtractField(oRow, PAYPubSan) = PAYTRAILERTEXT Then
+            If ExtractField(oRow, PAYTRAILERTEXTFIELDNUMBER) = PAYTRAILERTEXT Then
                 lngTrailerCount = ExtractField(oRow, PAYTRAILERRECCOUNTFIELDNUMBER) ' Assign the value last encountered from file against the int variable
             Else
 
@@ -947,7 +945,7 @@ ExitRoutine:
         cmdCSV = Nothing
         cnnCSV = Nothing
 
-        ProcessPaymentsStageOne = IIf(lngTransLines = 0, lngRowCount - STATHEADERS, lngTransLines)
+        ProcessPaymentsStageOne = IIf(lngTransLines = 0, lngRowCount - PAYHEADERS, lngTransLines)
         HourGlass(False)
     End Function
 
