@@ -220,9 +220,6 @@ ErrorHandler:
         Dim da As New OleDb.OleDbDataAdapter("Select * from tblLog Order By LogDateTime, ID", cnnMDB)
         Dim ds As New DataSet("logentries")
         Dim dr As DataRow
-        Dim strMsg As String
-
-        strMsg = ""
 
         Try
             da.Fill(ds)
@@ -268,7 +265,7 @@ ErrorHandler:
 
     Public Function ContainsRecords(ByVal pstrTable As String) As Boolean
 
-        Dim cmd As String = ""
+        Dim strSQL As String = ""
 
         Try
 
@@ -277,15 +274,13 @@ ErrorHandler:
             ' A full SELECT statement is used as given. Anything else is treated as a table name.
             ' The seven characters include the trailing space.
             If Left$(pstrTable, 7).ToUpper = "SELECT " Then
-                cmd = pstrTable
+                strSQL = pstrTable
             Else
-                cmd = "Select * from " & pstrTable
+                strSQL = "Select * from " & pstrTable
             End If
 
-            Dim da As New OleDb.OleDbDataAdapter(cmd, cnnMDB)
+            Dim da As New OleDb.OleDbDataAdapter(strSQL, cnnMDB)
             Dim ds As New DataSet("tablerows")
-
-            Dim strMsg As String = ""
 
             da.Fill(ds)
 
@@ -319,8 +314,8 @@ ErrorHandler:
         CloseMDB()
 
         strTemp = "d" & TempFileNumber()
-        glrSplitPath(gstrMDBPath, strFolder, strName, strDrive, strExt)
-        strTemp = strFolder & strName & strTemp
+        glrSplitPath(gstrMDBPath, strDrive, strFolder, strName, strExt)
+        strTemp = strDrive & strFolder & strTemp
 
         ' Compact into the temporary copy, then put the copy in the database's place
         CreateObject("JRO.JetEngine").CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & gstrMDBPath, _
