@@ -93,7 +93,6 @@ Public Class AppParamsMDB
         cn.Open()
         Dim da As New OleDbDataAdapter("Select * from " & mstrParamTable, cn)
         Dim ds As New DataSet("paramentries")
-        Dim strTemp As String = ""
         da.Fill(ds)
         Dim row As DataRow
         ' Rows with a blank value are skipped. A key never defined through Add gives an empty
@@ -123,7 +122,7 @@ Load_Err:
         Resume Load_CleanUp
     End Function
 
-    Public Sub DubugShow()
+    Public Sub DebugShow()
         Dim colKeys As ICollection = mcolParams.Keys
         ' With no entries the bound is -1, which gives an empty array.
         Dim aryKeys(mcolParams.Count - 1) As String
