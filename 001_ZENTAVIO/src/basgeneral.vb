@@ -368,7 +368,6 @@ ExitPoint:
         Dim strSAN, strUser, strPassword, strFolder As String
         Dim strMessage As String
         Dim strLogUrl As String
-        Dim lngErr As Long
         Dim strResult As String
 
 
@@ -495,7 +494,6 @@ ExitPoint:
         Dim strSAN, strUser, strPassword, strFolder As String
         Dim strMessage As String
         Dim strLogUrl As String
-        Dim lngErr As Long
 
         DownloadPayments = False
         Dim strResult As String
@@ -602,7 +600,6 @@ ExitPoint:
         ' Check has correct number of headers
 
         Dim objFile As New TextFile
-        Dim strText As String                                  ' Checks that we got something back from Batch
 
         objFile.Path = pstrFileName
         objFile.OpenMode = TextFile.TextFileOpenMode.tfOpenReadOnly
@@ -663,7 +660,6 @@ ExitPoint:
 
         Dim lngTransLines As Long
         Dim lngTrailerCount As Long = -1
-        Dim lngHeadersLeft As Long
         Dim lngRowCount As Long
 
         Dim strSQLIns As String
@@ -818,7 +814,6 @@ ExitRoutine:
 
         Dim lngTransLines As Long
         Dim lngTrailerCount As Long = -1
-        Dim lngHeadersLeft As Long
         Dim lngRowCount As Long
         Dim strProcDate As String
         Dim strBsSan As String

@@ -408,7 +408,6 @@ exit_here:
         Dim lngCount As Long
         Dim tgvParams As New CommaList
         Dim tgvAllowable As New CommaList
-        Dim boolfound As Boolean
 
         'Load up lists
         tgvAllowable.Text = varAllowable
