@@ -52,8 +52,6 @@ Next_Version:
 
       I = I - 1
 
-6:
-7:
 10:   OutputToLog("Attempt to link to sage version " & SAGEVERSIONSTART + I & " (SDOEngine." & SAGEVERSIONSTART + I & ")", 3)
 
 11:   oSDO = CreateObject("SDOEngine." & SAGEVERSIONSTART + I)
@@ -76,7 +74,6 @@ Next_Version:
 
 41:     If Not oSDO.IsRegistered Then
 42:       MsgBox("3rd Party Integration has not been enabled", vbCritical, "Registration Failed")
-43:
         End If
 
 50:     mintConnected = True
@@ -84,7 +81,6 @@ Next_Version:
 
 55:     I = -1
 
-60:
       End If
 
     Loop
