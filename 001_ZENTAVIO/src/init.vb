@@ -498,7 +498,7 @@ ErrorHandler:
     ''' </summary>
     Public Function FindSageDataPath() As String
         Dim f As New TextFile
-        f.Path = "C:\ProgramData\Sage\Accounts\2025\company"
+        f.Path = SAGECOMPANYPATH & "\company"
         If f.Exists Then
             f.OpenMode = TextFile.TextFileOpenMode.tfOpenReadOnly
             f.OpenFile()
@@ -511,7 +511,7 @@ ErrorHandler:
             Loop While Len(f.Text) = 0 And f.EndOfFile = False
             ' If the file holds only blank lines, the base accounts folder is used instead.
             If Len(strText) = 0 Then
-                strText = "C:\ProgramData\Sage\Accounts\2025"
+                strText = SAGECOMPANYPATH
             End If
             ' The trailing backslash is removed so the appended "\accdata\" does not produce a
             ' doubled separator.
@@ -523,7 +523,7 @@ ErrorHandler:
             f = Nothing
 
         Else
-            FindSageDataPath = "C:\ProgramData\Sage\Accounts\2025\company.000\accdata\"
+            FindSageDataPath = SAGECOMPANYPATH & "\company.000\accdata\"
             f = Nothing
         End If
     End Function
