@@ -107,7 +107,7 @@ Module mdbroutines
         'Only output if at the correct level
         If pintLevel <=
                 CInt(init.Params.Item("Config/LogLevel")) Then
-            pstrText = "(16.1) " & pstrText
+            pstrText = "(" & PACKAGE_VERSION & ") " & pstrText
             cmd.Connection = cnnMDB
             ' OleDb binds ? placeholders by position, not by the parameter name given.
             cmd.CommandText = "Insert into tblLog (LogText) Values (?)"
